@@ -1,0 +1,1 @@
+<%@ Application Inherits="UI.OffSet.Web.Global_asax" Language="C#" %>
