@@ -1,17 +1,18 @@
 Imports System.Data.SqlClient
 
 ' FrmOffSetV1 declares these panels (objCtrl3, objCtrl5, objCtrl7) but loads none of them, so
-' each stays Nothing and every call on it is guarded. They have no markup.
+' each stays Nothing and every call on it is guarded. They have no markup and no fields, so
+' they hold no data of their own: SaveData has nothing to write and CancelData nothing to drop.
 Namespace Global.AppCtrls
     Public Class UCPayDtlProd
         Inherits System.Web.UI.UserControl
 
         Public Sub SaveData(Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing)
-            Throw New NotImplementedException()
+            '無輸入欄位,無資料可存(見檔頭)
         End Sub
 
         Public Sub CancelData()
-            Throw New NotImplementedException()
+            '無輸入欄位,無資料可重讀(見檔頭)
         End Sub
     End Class
 
@@ -19,7 +20,7 @@ Namespace Global.AppCtrls
         Inherits System.Web.UI.UserControl
 
         Public Sub SaveData(Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing)
-            Throw New NotImplementedException()
+            '無輸入欄位,無資料可存(見檔頭)
         End Sub
     End Class
 End Namespace
@@ -29,11 +30,11 @@ Namespace Global.AppCtrlGrpItem
         Inherits System.Web.UI.UserControl
 
         Public Sub SaveData(Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing)
-            Throw New NotImplementedException()
+            '無輸入欄位,無資料可存(見檔頭)
         End Sub
 
         Public Sub CancelData()
-            Throw New NotImplementedException()
+            '無輸入欄位,無資料可重讀(見檔頭)
         End Sub
     End Class
 End Namespace

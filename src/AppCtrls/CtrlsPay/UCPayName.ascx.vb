@@ -1,18 +1,46 @@
 Imports System.Data.SqlClient
+Imports System.Web.UI.WebControls
+Imports ToolsFun
 
 Namespace Global.AppCtrls
     ''' <summary>
-    ''' The payee of the selected entry.
+    ''' The payee (actPayName) of the selected entry; editable in add and edit.
     ''' </summary>
     Public Class UCPayName
-        Inherits System.Web.UI.UserControl
+        Inherits AppCtrlOffSet.UCActPayBase
 
-        Public Sub SaveData(Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing)
-            Throw New NotImplementedException()
+        Protected WithEvents TBApnName, TBApnIdNo As TextBox
+
+        Private Sub LoadData()
+            Dim objDt As DataTable = MsDbFun.GetDbTable("Select apnName, apnIdNo From actPayName Where " & GetKeyWhere(True), GetKeyParams())
+            TBApnName.Text = "" : TBApnIdNo.Text = ""
+            If objDt.Rows.Count > 0 Then
+                TBApnName.Text = objDt.Rows(0).Item("apnName") & ""
+                TBApnIdNo.Text = objDt.Rows(0).Item("apnIdNo") & ""
+            End If
+            ViewState("strLoadKey") = GetLoadKey()
         End Sub
 
+        Private Sub UCPayName_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+            '輸入中且資料未換,保留使用者輸入
+            If Not bolEditable OrElse ViewState("strLoadKey") <> GetLoadKey() Then LoadData()
+            TBApnName.Enabled = bolEditable
+            TBApnIdNo.Enabled = bolEditable
+        End Sub
+
+        '以畫面上的受款人取代該次付款的受款人,在呼叫端的交易中
+        Public Sub SaveData(Optional ByVal parSqlCm As SqlCommand = Nothing, Optional ByVal parTrans As SqlTransaction = Nothing)
+            parSqlCm = GetSaveCm(parSqlCm, parTrans)
+            ExecSql(parSqlCm, "Delete From actPayName Where " & GetKeyWhere(True))
+            If Trim(TBApnName.Text) = "" AndAlso Trim(TBApnIdNo.Text) = "" Then Exit Sub
+            ExecSql(parSqlCm, "Insert Into actPayName (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, apnName, apnIdNo) " & _
+                " Values (@acmYear, @acmNo, @acpPayYear, @acpPayNo, @acpPayNo1, @apnName, @apnIdNo)", _
+                New SqlParameter("@apnName", TBApnName.Text), New SqlParameter("@apnIdNo", TBApnIdNo.Text))
+        End Sub
+
+        '放棄輸入,重新讀取資料庫
         Public Sub CancelData()
-            Throw New NotImplementedException()
+            LoadData()
         End Sub
     End Class
 End Namespace
