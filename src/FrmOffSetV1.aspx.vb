@@ -31,7 +31,7 @@ Partial Public Class FrmOffSetV1
     '''<summary>
     '''CBAllowanceFalg 控制項。
     '''</summary>
-    Protected WithEvents CBAllowanceFalg As Global.System.Web.UI.WebControls.CheckBox
+    Protected WithEvents CBAllowanceFlag As Global.System.Web.UI.WebControls.CheckBox
 
     '''<summary>
     '''CBSeparateFlag 控制項。

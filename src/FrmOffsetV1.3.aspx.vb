@@ -73,6 +73,9 @@ Partial Public Class FrmOffSetV1
     End Sub
 
     Private Sub ClearMasterData() '空白主檔資料
+        TBAcmWordNum.Text = "" : TBAcmMarkDate.Text = "" : TBAcmMoney.Text = ""
+        DDLAcpPayNo1.Items.Clear()
+        TxtClear(False)
     End Sub
 
 
@@ -156,7 +159,7 @@ Partial Public Class FrmOffSetV1
             If DataGrid1.SelectedIndex < 0 Or DataGrid1.SelectedIndex > DataGrid1.Items.Count - 1 Then
                 WebMsgFun.Show("請點選一筆資料。")
             Else
-                Dim strPassFlag As String = "OK"
+                Dim strPassFlag As String = ChkAccSatatus()
                 If strPassFlag <> "OK" Then
                     WebMsgFun.Show(strPassFlag)
                 Else
@@ -240,7 +243,7 @@ Partial Public Class FrmOffSetV1
     '刪除
     Private Sub BtnDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnDelete.Click
         If DataGrid1.Items.Count > 0 Then
-            Dim strPassFlag As String = "OK"
+            Dim strPassFlag As String = ChkAccSatatus()
             If strPassFlag <> "OK" Then
                 WebMsgFun.Show(strPassFlag)
             Else
@@ -263,6 +266,7 @@ Partial Public Class FrmOffSetV1
             DDLSortPassFlag.SelectedIndex = DDLSortPassFlag.Items.Count - 1
         End If
         ViewState("strWorkStatus") = "search"
+        ClearGrid1Index()
         BindGrid1Data(0, 0, 0, 0, Nothing, 0, 0, Nothing, Nothing, Nothing, Nothing, Nothing)
     End Sub
     Private Sub CheckBtnFun() '檢查主檔btn
@@ -428,7 +432,7 @@ nextStep:
         CBSeparateFlag.Checked = IIf(parRow("acmProdKind") & "" = "1", True, False)
         TBAcmWordNum.Text = parRow("acmWordNum") & ""
         TBAcmWordNum.ToolTip = parRow("acmNo") & ""
-        TBAcmMarkDate.Text = parRow("acpMarkDate") & ""
+        TBAcmMarkDate.Text = WDateToCDate(parRow("acpMarkDate"))
         TBAcmMoney.Text = Format(Val(parRow("acpMoney") & ""), "#,0")
 
         Dim intAddAcmNo As Integer
