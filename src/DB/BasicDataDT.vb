@@ -3,43 +3,34 @@ Imports ToolsFun
 
 Namespace Global.DB.BasicData.DAT
     ''' <summary>
-    ''' The basic data lists: departments, account kinds, budget sources, work units. Each table
-    ''' has the code in its first column and the name in its second. A filter applies where its
-    ''' value is given (a level where &gt; 0); the where text (" And ...") is added as it is; the
-    ''' order text, when empty, is the code. Where a separator is given, column 0 is the year and
-    ''' the code joined by it (115:01), as FrmSearchPay1 keeps its outlays (version:code).
+    ''' The basic data lists, code in column 0 and name in column 1. A filter applies where its
+    ''' value is given (a level where &gt; 0: up to that level); the where text (" And ...") is
+    ''' added as it is; no order text orders by the code. With a separator, column 0 is the year
+    ''' and the code joined by it (115:01). Rows are in use from their start date to their end
+    ''' date (open when empty); parShowAll lists all.
     ''' </summary>
     Public Module BasicDataDT
 
-        ''' <summary>The departments in use on parDate (from depSDate to depEDate, open when empty), or all of them with parShowAll.</summary>
         Public Function GetDepDT(ByVal parDepCode As String, ByVal parDepName As String, ByVal parDepKind As String, ByVal parDate As String, ByVal parDepLevel As Integer, ByVal parShowAll As Boolean, ByVal parWhereTxt As String, ByVal parOrderTxt As String) As DataTable
-            Return GetListDT("depCode, depName From basDep Where 1=1", parWhereTxt, parOrderTxt, Nothing,
-                             "depCode=@", parDepCode, "depName=@", parDepName, "depLevel<=@", IIf(parDepLevel > 0, parDepLevel, Nothing),
-                             "depSDate<=@ And (depEDate Is Null Or depEDate>=@)", IIf(parShowAll, Nothing, parDate))
+            Return GetListDT("depCode, depName From basDep Where 1=1", parWhereTxt, parOrderTxt, Nothing, "depCode=@", parDepCode, "depName=@", parDepName,
+                             "depLevel<=@", IIf(parDepLevel > 0, parDepLevel, Nothing), "depSDate<=@ And (depEDate Is Null Or depEDate>=@)", IIf(parShowAll, Nothing, parDate))
         End Function
 
         Public Function GetAccKindDT(ByVal parAccKindCode As String, ByVal parAccKindName As String, ByVal parKind As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String) As DataTable
-            Return GetListDT("akdCode, akdName From basAccKind Where 1=1", parWhereTxt, parOrderTxt, Nothing,
-                             "akdCode=@", parAccKindCode, "akdName=@", parAccKindName)
+            Return GetListDT("akdCode, akdName From basAccKind Where 1=1", parWhereTxt, parOrderTxt, Nothing, "akdCode=@", parAccKindCode, "akdName=@", parAccKindName)
         End Function
 
-        ''' <summary>The budget sources of the year, up to parLevel (1: the top ones).</summary>
         Public Function GetBgtSourceDT(ByVal parBgtSourceCode As String, ByVal parYear As String, ByVal parBgtSourceName As String, ByVal parKind As String, ByVal parLevel As Integer, ByVal parUpCode As String, ByVal parSeparator As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String) As DataTable
-            Return GetListDT(CodePrefix("bgsYear", parSeparator) & "bgsCode, bgsName From basBgtSource Where 1=1", parWhereTxt, parOrderTxt, parSeparator,
-                             "bgsCode=@", parBgtSourceCode, "bgsYear=@", parYear, "bgsName=@", parBgtSourceName, "bgsLevel<=@", IIf(parLevel > 0, parLevel, Nothing))
+            Return GetListDT(CodePrefix("bgsYear", parSeparator) & "bgsCode, bgsName From basBgtSource Where 1=1", parWhereTxt, parOrderTxt, parSeparator, "bgsCode=@", parBgtSourceCode,
+                             "bgsYear=@", parYear, "bgsName=@", parBgtSourceName, "bgsLevel<=@", IIf(parLevel > 0, parLevel, Nothing))
         End Function
 
-        ''' <summary>The work units of the year.</summary>
         Public Function GetBizNameDT(ByVal parBizCode As String, ByVal parYear As String, ByVal parBizName As String, ByVal parKind As String, ByVal parUpCode As String, ByVal parSeparator As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String) As DataTable
-            Return GetListDT(CodePrefix("bizYear", parSeparator) & "bizCode, bizName From basBizName Where 1=1", parWhereTxt, parOrderTxt, parSeparator,
-                             "bizCode=@", parBizCode, "bizYear=@", parYear, "bizName=@", parBizName)
+            Return GetListDT(CodePrefix("bizYear", parSeparator) & "bizCode, bizName From basBizName Where 1=1", parWhereTxt, parOrderTxt, parSeparator, "bizCode=@", parBizCode,
+                             "bizYear=@", parYear, "bizName=@", parBizName)
         End Function
 
-        ''' <summary>
-        ''' "Select " and parSql (the select list, From and Where), each condition whose value is
-        ''' given (its "@" a parameter holding the value), the where text and the order.
-        ''' parSeparator is the select list's parameter @Sep.
-        ''' </summary>
+        ''' <summary>"Select " parSql, " And " each condition with a value (its "@" a parameter), the where and order texts.</summary>
         Friend Function GetListDT(ByVal parSql As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String, ByVal parSeparator As String, ByVal ParamArray parConds() As Object) As DataTable
             Dim objParams As New List(Of SqlParameter)
             If InStr(parSql, "@Sep") > 0 Then objParams.Add(New SqlParameter("@Sep", parSeparator))
@@ -52,7 +43,6 @@ Namespace Global.DB.BasicData.DAT
             Return MsDbFun.GetDbTable("Select " & parSql & parWhereTxt & " Order By " & IIf(parOrderTxt = Nothing, "1", parOrderTxt), objParams.ToArray())
         End Function
 
-        ''' <summary>The year or version column and the separator before the code, where a separator is given.</summary>
         Friend Function CodePrefix(ByVal parPrefixCol As String, ByVal parSeparator As String) As String
             Return IIf(parSeparator = Nothing, "", "LTRIM(STR(" & parPrefixCol & "))+@Sep+")
         End Function
