@@ -3,7 +3,7 @@
 #                                 prints "N passed, N failed"
 #                ./site.sh start  starts the site for use and prints the address of FrmOffSetV1
 #                ./site.sh stop   stops what start started
-# Services: PostgreSQL 15 on 127.0.0.1:54329 (data in .run/pg), the SQL Server stand-in on 14330,
+# Services: PostgreSQL 15 on 127.0.0.1:54329 (data in /tmp/uioffset-pg, where the postgres user can reach it), the SQL Server stand-in on 14330,
 # fastcgi-mono-server4 on 9190, nginx on 127.0.0.1:8080. Logs and pid files go to .run/.
 set -euo pipefail
 shopt -s nullglob
@@ -11,7 +11,7 @@ cd "$(dirname "$0")"
 ROOT=$(pwd)
 XUNIT=$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 PGBIN=/usr/lib/postgresql/15/bin
-PGDATA=$ROOT/.run/pg
+PGDATA=/tmp/uioffset-pg
 PSQL="psql -h 127.0.0.1 -p 54329 -U postgres -v ON_ERROR_STOP=1 -q"
 export PGOPTIONS="-c client_min_messages=warning"
 

@@ -29,7 +29,7 @@ Partial Public Class FrmOffSetV1
     Protected WithEvents TBAcpPassDate As Global.System.Web.UI.WebControls.TextBox
 
     '''<summary>
-    '''CBAllowanceFalg 控制項。
+    '''CBAllowanceFlag 控制項。
     '''</summary>
     Protected WithEvents CBAllowanceFlag As Global.System.Web.UI.WebControls.CheckBox
 
