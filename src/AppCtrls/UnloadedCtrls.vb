@@ -2,8 +2,8 @@ Imports System.Data.SqlClient
 
 ' Plain stand-ins for panels of the larger system. FrmOffSetV1 declares them (objCtrl3,
 ' objCtrl5, objCtrl7) but loads none of them, so each stays Nothing and every call on it is
-' guarded. They have no markup and no fields, so
-' they hold no data of their own: SaveData has nothing to write and CancelData nothing to drop.
+' guarded. They have no markup and no fields, so they hold no data of their own: SaveData has
+' nothing to write and CancelData nothing to drop.
 Namespace Global.AppCtrls
     Public Class UCPayDtlProd
         Inherits System.Web.UI.UserControl
