@@ -8,8 +8,26 @@ Namespace Global.AppCtrlOffSet
     ''' The keys FrmOffSetV1's SetAllCtrlVariable hands its panels, kept in ViewState so that
     ''' SaveData and CancelData on a later postback still know them.
     ''' </summary>
-    Public Class UCActPayBase
+    Public MustInherit Class UCActPayBase
         Inherits System.Web.UI.UserControl
+
+        '讀取並顯示目前關鍵值的資料
+        Protected MustOverride Sub LoadData()
+
+        Private Sub ShowData()
+            LoadData()
+            ViewState("strLoadKey") = GetLoadKey()
+        End Sub
+
+        Private Sub UCActPayBase_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+            '輸入中且資料未換,保留使用者輸入
+            If Not bolEditable OrElse ViewState("strLoadKey") <> GetLoadKey() Then ShowData()
+        End Sub
+
+        '放棄輸入,重新讀取資料庫
+        Public Sub CancelData()
+            ShowData()
+        End Sub
 
         Public Property intAcmYear As Integer
             Get
@@ -124,7 +142,7 @@ Namespace Global.AppCtrlOffSet
 
         Protected WithEvents LBAcmWordNum, LBAcpPayNo, LBAcpMarkDate, LBAcpMoney, LBAcpMemo As Label
 
-        Private Sub UCActPay1_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+        Protected Overrides Sub LoadData()
             Dim strSql As String = " Select M.acmWordNum, P.acpPayNo, P.acpMarkDate, P.acpMoney, P.acpMemo " & vbCrLf &
                 "       From actPay P Left Join actMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo " & vbCrLf &
                 "       Where P.acmYear=@acmYear And P.acmNo=@acmNo And P.acpPayYear=@acpPayYear And P.acpPayNo=@acpPayNo"

@@ -31,18 +31,12 @@ Namespace Global.AppCtrlOffSet
             End Get
         End Property
 
-        Private Sub LoadData()
+        Protected Overrides Sub LoadData()
             Dim objDt As DataTable = MsDbFun.GetDbTable("Select acvNo1, acvMoney, acvMemo, acvExchNo From actPayVisa1 Where " & _
                 GetKeyWhere(True) & " Order By acvNo1", GetKeyParams())
             If bolEditable Then objDt.Rows.Add(objDt.NewRow()) '新增憑證的空白列
             RPVisa.DataSource = objDt
             RPVisa.DataBind()
-            ViewState("strLoadKey") = GetLoadKey()
-        End Sub
-
-        Private Sub UCActPayVisa1_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-            '輸入中且資料未換,保留使用者輸入
-            If Not bolEditable OrElse ViewState("strLoadKey") <> GetLoadKey() Then LoadData()
         End Sub
 
         ''' <summary>
@@ -65,11 +59,6 @@ Namespace Global.AppCtrlOffSet
                     New SqlParameter("@acvMemo", CType(objItem.FindControl("TBAcvMemo"), TextBox).Text), _
                     New SqlParameter("@acvExchNo", CType(objItem.FindControl("LBAcvExchNo"), Label).Text))
             Next
-        End Sub
-
-        '放棄輸入,重新讀取資料庫
-        Public Sub CancelData()
-            LoadData()
         End Sub
     End Class
 End Namespace

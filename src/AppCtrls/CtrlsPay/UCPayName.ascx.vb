@@ -11,19 +11,16 @@ Namespace Global.AppCtrls
 
         Protected WithEvents TBApnName, TBApnIdNo As TextBox
 
-        Private Sub LoadData()
+        Protected Overrides Sub LoadData()
             Dim objDt As DataTable = MsDbFun.GetDbTable("Select apnName, apnIdNo From actPayName Where " & GetKeyWhere(True), GetKeyParams())
             TBApnName.Text = "" : TBApnIdNo.Text = ""
             If objDt.Rows.Count > 0 Then
                 TBApnName.Text = objDt.Rows(0).Item("apnName") & ""
                 TBApnIdNo.Text = objDt.Rows(0).Item("apnIdNo") & ""
             End If
-            ViewState("strLoadKey") = GetLoadKey()
         End Sub
 
         Private Sub UCPayName_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-            '輸入中且資料未換,保留使用者輸入
-            If Not bolEditable OrElse ViewState("strLoadKey") <> GetLoadKey() Then LoadData()
             TBApnName.Enabled = bolEditable
             TBApnIdNo.Enabled = bolEditable
         End Sub
@@ -36,11 +33,6 @@ Namespace Global.AppCtrls
             ExecSql(parSqlCm, "Insert Into actPayName (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, apnName, apnIdNo) " & _
                 " Values (@acmYear, @acmNo, @acpPayYear, @acpPayNo, @acpPayNo1, @apnName, @apnIdNo)", _
                 New SqlParameter("@apnName", TBApnName.Text), New SqlParameter("@apnIdNo", TBApnIdNo.Text))
-        End Sub
-
-        '放棄輸入,重新讀取資料庫
-        Public Sub CancelData()
-            LoadData()
         End Sub
     End Class
 End Namespace
