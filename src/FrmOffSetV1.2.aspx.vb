@@ -58,7 +58,7 @@ Partial Public Class FrmOffSetV1
                 tbTemp1 = FindControl("TBAcpPassDate")
                 If Not tbTemp1 Is Nothing Then tbTemp1.Text = BaseBiz.WDateToCDate(dt.Rows(i)!acpPassDate & "")
                 tbTemp1 = FindControl("TBAcpPassMemo")
-                If Not tbTemp1 Is Nothing Then tbTemp1.Text = BaseBiz.WDateToCDate(dt.Rows(i)!acpMemo & "")
+                If Not tbTemp1 Is Nothing Then tbTemp1.Text = dt.Rows(i)!acpPassMemo & ""
 
                 tbTemp1 = FindControl("TBAcpMoney")
                 If Not tbTemp1 Is Nothing Then tbTemp1.Text = Format(Val(dt.Rows(i)!acpMoney & ""), "#,0")
@@ -137,7 +137,9 @@ Partial Public Class FrmOffSetV1
         If strLoadAddMe <> "" Then
             strWhereTxt &= " Or M.acmWordNum='" & Replace(strLoadAddMe, "'", "''") & "'" & vbCrLf
         End If
-        parWhereTxt &= strWhereTxt
+        '呼叫端傳入的 parWhereTxt 是查詢視窗的欄位(TBFindSql),由 GetActPayDT2 以參數組成條件
+        Dim strFindTxt As String = parWhereTxt
+        parWhereTxt = strWhereTxt
 
         If strDefAcmWordNum <> Nothing Then
             parWhereTxt &= " And M.acmWordNum='" & Replace(strDefAcmWordNum, "'", "''") & "'"
@@ -158,7 +160,7 @@ Partial Public Class FrmOffSetV1
 
         dt = DQL.GetActPayDT2(intDefYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, 0, 0, parWorkUnitNo, _
                                   parBgtUnitNo, parAcmWordNum, strDefKidNum, strDefKidNumNot, parSMonth, parEMonth, "1", _
-                                  parWhereTxt, parOrderTxt, Nothing, Nothing, Nothing)
+                                  parWhereTxt, parOrderTxt, Nothing, Nothing, Nothing, strFindTxt)
 
 
         Return dt
@@ -171,15 +173,19 @@ Partial Public Class FrmOffSetV1
                                       Optional ByVal parField As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
 
         Dim dt As DataTable
+        Dim strOrderTxt As String = Nothing '只採用 DataGrid1_SortCommand 寫入的排序(欄位的 SortExpression 加 ASC 或 DESC)
+        For Each objCol As DataGridColumn In DataGrid1.Columns
+            If objCol.SortExpression <> "" AndAlso (TBOrderTxt.Value = objCol.SortExpression & " ASC" Or TBOrderTxt.Value = objCol.SortExpression & " DESC") Then strOrderTxt = TBOrderTxt.Value
+        Next
 
         If strLoadSortDepFlag = 0 Then
             dt = LoadGrid1Data(parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, _
                                      parAcmWordNum, parSMonth, IIf(parEMonth <> 0, parEMonth, Server.HtmlEncode(DDLSortMonth.SelectedValue)), _
-                                     Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, parField, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Server.HtmlDecode(Server.HtmlEncode(TBOrderTxt.Value)))
+                                     Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, parField, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), strOrderTxt)
         Else
             dt = LoadGrid1Data(parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, _
                                     parAcmWordNum, parSMonth, IIf(parEMonth <> 0, parEMonth, Server.HtmlEncode(DDLSortMonth.SelectedValue)), _
-                                    Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), parField, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Server.HtmlDecode(Server.HtmlEncode(TBOrderTxt.Value)))
+                                    Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), parField, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), strOrderTxt)
         End If
         DataGrid1.DataSource = dt
         LBRecordCnt.Text = dt.Rows.Count

@@ -17,7 +17,8 @@ Partial Public Class FrmOffSetV1
 #Region "副程式定義,設定網頁上之控制變數資料"
 
     ''' <summary>
-    ''' Returns "Y" after the commit and sync, or "N" after showing the error and rolling back.
+    ''' Returns "Y" after the commit and sync, or "N" after showing the error and rolling back
+    ''' what is not yet committed.
     ''' Without a declared type, the result is an Object.
     ''' </summary>
     Private Function UpdateAddData()
@@ -107,10 +108,10 @@ Partial Public Class FrmOffSetV1
             End If
 
 
-            Dim sqlTe As SqlTransaction
+            Dim sqlTe As SqlTransaction = SqlTran
             ' This must run before InsertActPay1Data. It puts the next pay number at the top of
-            ' DDLAcpPayNo1 and selects it, and that SelectedValue is what the insert stores. sqlTe
-            ' is never assigned, so the lookup receives Nothing as its transaction.
+            ' DDLAcpPayNo1 and selects it, and that SelectedValue is what the insert stores. The
+            ' lookup runs in the insert's transaction.
             GetMaxPayNo1(sqlTe)
 
             ' Commas are stripped from the amount, so "1,234" is stored as 1234. An empty amount
@@ -172,7 +173,7 @@ Partial Public Class FrmOffSetV1
 
         Catch ex As Exception
             ToolsFun.WebMsgFun.Show(ex.Message)
-            SqlTran.Rollback()
+            If Not SqlTran.Connection Is Nothing Then SqlTran.Rollback()
             Return "N"
         Finally
 

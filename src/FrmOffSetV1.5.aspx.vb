@@ -175,7 +175,7 @@ Partial Public Class FrmOffSetV1
             Return "Y"
         Catch ex As Exception
             ToolsFun.WebMsgFun.Show(ex.Message)
-            SqlTran.Rollback()
+            If Not SqlTran.Connection Is Nothing Then SqlTran.Rollback()
             Return "N"
         Finally
             SqlCm.Dispose()
@@ -204,7 +204,7 @@ Partial Public Class FrmOffSetV1
             Return "Y"
         Catch ex As Exception
             ToolsFun.WebMsgFun.Show(ex.Message)
-            SqlTran.Rollback()
+            If Not SqlTran.Connection Is Nothing Then SqlTran.Rollback()
             Return "N"
         Finally
             SqlCm.Dispose()

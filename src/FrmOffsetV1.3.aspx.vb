@@ -304,8 +304,6 @@ Partial Public Class FrmOffSetV1
 
             If objCtrl2.strVisaMoneyLeftFlag = "0" Then
                 BtnAdd.Enabled = False
-            Else
-                BtnAdd.Enabled = True
             End If
         End If
 

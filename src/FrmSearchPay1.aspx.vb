@@ -59,15 +59,15 @@ Public Class FrmSearchPay1
 
     Protected Sub DDLBgtDep_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDLBgtDep.SelectedIndexChanged
         Dim StrDate As String
-        ' intDefYear is set in Page_Load, which runs before change events. The date uses today's
-        ' month and day with the session year.
-        StrDate = CStr(intDefYear + 1911) + "/" + Today.Month.ToString() + "/" + Today.Day.ToString()
+        ' intDefYear is set in Page_Load, which runs before change events. As there, only the
+        ' current year uses today's date; any other year uses 31 December.
+        StrDate = IIf(intDefYear + 1911 = Date.Today.Year, CStr(intDefYear + 1911) + "/" + Today.Month.ToString() + "/" + Today.Day.ToString(), CStr(intDefYear + 1911) + "/12/31")
         WebDDListFun.SetItems(DDLPlan, DB.LSBAct.DAT.BaseCodeDT.GetDepPlanDT(Nothing, intDefYear, DDLBgtDep.SelectedValue, Nothing, StrDate, Nothing, ":", False, 1, Nothing, Nothing, False, False), "......", Nothing, False, True)
     End Sub
 
     Protected Sub DDLPlan_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDLPlan.SelectedIndexChanged
         Dim StrDate As String
-        StrDate = CStr(intDefYear + 1911) + "/" + Today.Month.ToString() + "/" + Today.Day.ToString()
+        StrDate = IIf(intDefYear + 1911 = Date.Today.Year, CStr(intDefYear + 1911) + "/" + Today.Month.ToString() + "/" + Today.Day.ToString(), CStr(intDefYear + 1911) + "/12/31")
 
         ' The current selection is read before the list is refilled.
         Dim Strval As String() = DDLOul.SelectedValue.Split(":")

@@ -93,7 +93,7 @@ Public Class FrmOffSetV1Tests
         Pays("", "", "")
         Dim c As SiteClient = Open()
         Post(c, "__EVENTTARGET", "DDLSortMonth", "DDLSortMonth", "1")
-        Post(c, "TBFindSql", " And M.acmWordNum='W3'", "BtnSearch", "查詢")
+        Post(c, "TBFindSql", "&TBMemo=" & Uri.EscapeDataString("付款3"), "BtnSearch", "查詢")
         Assert.Equal("W3", Words(c))
         Assert.Contains("<option selected=""selected"" value=""0"">全年", c.Html)
     End Sub
@@ -122,9 +122,11 @@ Public Class FrmOffSetV1Tests
     <Fact>
     Public Sub Job06And07_SelectARowThenPickAnEntry()
         Pays("1", "00")
+        SiteClient.Sql("Update actPay Set acpPassFlag='1' Where acmNo=2")
         Dim c As SiteClient = Open()
         Post(c, "__EVENTTARGET", Link(c, "選取", 1))
         Assert.Equal("W2", c.ValueOf("TBAcmWordNum"))
+        Assert.Contains("name=""BtnAdd"" value=""新增"" disabled=""disabled""", c.Html)
         Assert.Equal("*第 1 次,第 2 次,未轉正", Entries(c))
         Post(c, "__EVENTTARGET", "DDLAcpPayNo1", "DDLAcpPayNo1", "2")
         Assert.Equal("200", c.ValueOf("TBAcpMoney"))

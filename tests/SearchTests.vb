@@ -59,8 +59,8 @@ Public Class SearchTests
         Next
         Dim c As New SiteClient
         c.GetPage("/OffSet/FrmOffSetV1.aspx")
-        ' BtnOK's where text with 預算單位 S1 and 用途別 1:O1 chosen
-        c.PostBack(New Dictionary(Of String, String) From {{"TBFindSql", " And M.acmBgtDepCode='S1' And (M1.acmCodeVer='1' And M1.acmOutlayCode='O1')"}, {"BtnSearch", c.ValueOf("BtnSearch")}})
+        ' BtnOK's fields with 預算單位 S1 and 用途別 1:O1 chosen
+        c.PostBack(New Dictionary(Of String, String) From {{"TBFindSql", "&DDLBgtDep=S1&DDLOul=1%3AO1"}, {"BtnSearch", c.ValueOf("BtnSearch")}})
         Assert.Equal("1", c.ValueOf("LBRecordCnt"))
         Assert.Contains("SQ01", c.Html)
     End Sub

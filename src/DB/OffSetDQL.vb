@@ -10,11 +10,11 @@ Namespace Global.DB.OffSet.DAT
 
         ''' <summary>
         ''' The payments list: each filter applies where its key is &gt; 0 or its text is not empty,
-        ''' then the caller's where text (" And ..." clauses on M, M1, P) as it is, then the order
-        ''' text (empty: by word number and payment). The schema has no prepay flag, so
-        ''' parAcvPrePayFlag is not read.
+        ''' then the search dialog's fields (FindWhere), then the caller's where text (" And ..."
+        ''' clauses on M, M1, P) as it is, then the order text (empty: by word number and payment).
+        ''' The schema has no prepay flag, so parAcvPrePayFlag is not read.
         ''' </summary>
-        Public Function GetActPayDT2(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, ByVal parAcpPayMonth As Integer, ByVal parWorkDepCode As String, ByVal parBgtDepCode As String, ByVal parAcmWordNum As String, ByVal parAcmKidNum As String, ByVal parAcmKidNumNot As String, ByVal parSMonth As Integer, ByVal parEMonth As Integer, ByVal parAcvPrePayFlag As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String, ByVal parSqlCm As SqlCommand, ByVal parTrans As SqlTransaction, ByVal parCn As SqlConnection) As DataTable
+        Public Function GetActPayDT2(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpPayNo1 As Integer, ByVal parAcpPayMonth As Integer, ByVal parWorkDepCode As String, ByVal parBgtDepCode As String, ByVal parAcmWordNum As String, ByVal parAcmKidNum As String, ByVal parAcmKidNumNot As String, ByVal parSMonth As Integer, ByVal parEMonth As Integer, ByVal parAcvPrePayFlag As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String, ByVal parSqlCm As SqlCommand, ByVal parTrans As SqlTransaction, ByVal parCn As SqlConnection, Optional ByVal parFindTxt As String = Nothing) As DataTable
             Dim objParams As New List(Of SqlParameter)
             Dim strSql As String = "Select M.acmYear, M.acmNo, COALESCE(M1.acmNo1,0) As acmNo1, P.acpPayYear, P.acpPayNo, M.acmWordNum, M.acmProdLevelKind, M.acmProdKind," &
                 " M.acmWorkDepCode, M.acmBgtDepCode, M.acmWorkUserNo, M.acmKidNum, M.acmUnitPassFlag, P.acpWorkMonth, P.acpMarkDate, P.acpMoney, P.acpMemo, P.acpReadyFlag, P.acpPassFlag" &
@@ -22,7 +22,7 @@ Namespace Global.DB.OffSet.DAT
                 " Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo And M1.acmNo1=P.acmNo1" &
                 " Where 1=1" & PayWhere(objParams, "P", parAcmYear, parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayMonth, parWorkDepCode, parBgtDepCode, parAcmWordNum, parAcmKidNum, parAcmKidNumNot, parSMonth, parEMonth)
             If parAcpPayNo1 > 0 Then strSql &= Cond(objParams, "Exists (Select PD.acpPayNo1 From actPay1 PD Where PD.acmYear=P.acmYear And PD.acmNo=P.acmNo And PD.acpPayYear=P.acpPayYear And PD.acpPayNo=P.acpPayNo And PD.acpPayNo1=@)", parAcpPayNo1)
-            strSql &= parWhereTxt & " Order By " & IIf(Trim(parOrderTxt & "") = "", "M.acmWordNum, P.acpPayYear, P.acpPayNo", parOrderTxt)
+            strSql &= FindWhere(objParams, parFindTxt) & parWhereTxt & " Order By " & IIf(Trim(parOrderTxt & "") = "", "M.acmWordNum, P.acpPayYear, P.acpPayNo", parOrderTxt)
             Return GetDT(strSql, objParams, parSqlCm, parTrans, parCn)
         End Function
 
@@ -69,6 +69,38 @@ Namespace Global.DB.OffSet.DAT
             If parAcmWordNum <> "" Then strWhere &= Cond(parParams, "M.acmWordNum=@", parAcmWordNum)
             If parAcmKidNum <> "" Then strWhere &= Cond(parParams, "M.acmKidNum=@", parAcmKidNum)
             If parAcmKidNumNot <> "" Then strWhere &= Cond(parParams, "COALESCE(M.acmKidNum,'')<>@", parAcmKidNumNot)
+            Return strWhere
+        End Function
+
+        ''' <summary>
+        ''' The search dialog's fields (FrmSearchPay1's BtnOK: name=value pairs as in a query
+        ''' string), each one condition with its value as a parameter; of a list value
+        ''' "version:code" or "year:code" the parts before and after ":". Other names are skipped.
+        ''' </summary>
+        Private Function FindWhere(ByVal parParams As List(Of SqlParameter), ByVal parFindTxt As String) As String
+            Dim strWhere As String = ""
+            Dim objFind As Specialized.NameValueCollection = Web.HttpUtility.ParseQueryString(parFindTxt & "")
+            Dim strVisa As String = "Exists (Select V.acvNo1 From actPayVisa1 V Where V.acmYear=P.acmYear And V.acmNo=P.acmNo And V.acpPayYear=P.acpPayYear And V.acpPayNo=P.acpPayNo And "
+            For Each strName As String In objFind.AllKeys
+                Dim strVal As String = objFind(strName)
+                Dim strParts As String() = strVal.Split(":"c)
+                Select Case strName
+                    Case "DDLWorkDep" : strWhere &= Cond(parParams, "M.acmWorkDepCode=@", strVal)
+                    Case "DDLBgtDep" : strWhere &= Cond(parParams, "M.acmBgtDepCode=@", strVal)
+                    Case "DDLPlan" : strWhere &= Cond(parParams, "M1.acmCodeVer=@", Val(strParts(0))) & Cond(parParams, "M1.acmPlanCode=@", strParts(UBound(strParts)))
+                    Case "DDLOul" : strWhere &= Cond(parParams, "M1.acmCodeVer=@", Val(strParts(0))) & Cond(parParams, "M1.acmOutlayCode=@", strParts(UBound(strParts)))
+                    Case "DDLAccKind" : strWhere &= Cond(parParams, "M.acmAccKind=@", strVal)
+                    Case "DDLBgtSource" : strWhere &= Cond(parParams, "M.acmBgtSource=@", strParts(UBound(strParts)))
+                    Case "DDLWorkUnit" : strWhere &= Cond(parParams, "M.acmBizCode=@", strParts(UBound(strParts)))
+                    Case "DDLMonth" : strWhere &= Cond(parParams, "P.acpWorkMonth=@", Val(strVal))
+                    Case "DDLPayKind" : strWhere &= Cond(parParams, "P.acpPayKind=@", strVal)
+                    Case "TBStaff" : strWhere &= Cond(parParams, "(M.acmEmpNo=@ Or M.acmWorkUserNo=@)", strVal)
+                    Case "TBMemo" : strWhere &= Cond(parParams, "P.acpMemo Like @", "%" & strVal & "%")
+                    Case "TBMoney" : strWhere &= Cond(parParams, "P.acpMoney=@", Val(strVal))
+                    Case "TBAcvMemo" : strWhere &= Cond(parParams, strVisa & "V.acvMemo Like @)", "%" & strVal & "%")
+                    Case "TBacvMoney" : strWhere &= Cond(parParams, strVisa & "V.acvMoney=@)", Val(strVal))
+                End Select
+            Next
             Return strWhere
         End Function
 

@@ -5,28 +5,22 @@
 <meta charset="utf-8" />
 <title>付款資料查詢</title>
 <script type="text/javascript">
-// Each filled field: one condition on FrmOffSetV1's list (aliases M, M1, P of GetActPayDT2).
-// {0} is the value, quotes doubled; {1} and {2} its parts before and after ":" (version:code, year:code).
-var strVisa = "Exists (Select V.acvNo1 From actPayVisa1 V Where V.acmYear=P.acmYear And V.acmNo=P.acmNo And V.acpPayYear=P.acpPayYear And V.acpPayNo=P.acpPayNo And ";
-var arrConds = [["DDLWorkDep", "M.acmWorkDepCode='{0}'"], ["DDLBgtDep", "M.acmBgtDepCode='{0}'"],
-    ["DDLPlan", "(M1.acmCodeVer='{1}' And M1.acmPlanCode='{2}')"], ["DDLOul", "(M1.acmCodeVer='{1}' And M1.acmOutlayCode='{2}')"],
-    ["DDLAccKind", "M.acmAccKind='{0}'"], ["DDLBgtSource", "M.acmBgtSource='{2}'"], ["DDLWorkUnit", "M.acmBizCode='{2}'"],
-    ["DDLMonth", "P.acpWorkMonth='{0}'"], ["DDLPayKind", "P.acpPayKind='{0}'"],
-    ["TBStaff", "(M.acmEmpNo='{0}' Or M.acmWorkUserNo=N'{0}')"], ["TBMemo", "P.acpMemo Like N'%{0}%'"], ["TBMoney", "P.acpMoney='{0}'"],
-    ["TBAcvMemo", strVisa + "V.acvMemo Like N'%{0}%')"], ["TBacvMoney", strVisa + "V.acvMoney='{0}')"]];
+// Each filled field goes to the opener's TBFindSql as name=value, as in a query string (FrmOffSetV1's
+// list turns each into one condition with its value as a parameter: FindWhere in DB/OffSetDQL.vb),
+// what was asked to its TBSearchSql; then its search runs.
+var arrFields = ["DDLWorkDep", "DDLBgtDep", "DDLPlan", "DDLOul", "DDLAccKind", "DDLBgtSource", "DDLWorkUnit",
+    "DDLMonth", "DDLPayKind", "TBStaff", "TBMemo", "TBMoney", "TBAcvMemo", "TBacvMoney"];
 
-// The where text goes to the opener's TBFindSql, what was asked to its TBSearchSql; then its search runs.
 function BtnOK_onclick() {
-    var strWhere = "", strShow = "";
-    for (var i = 0; i < arrConds.length; i++) {
-        var objField = document.getElementById(arrConds[i][0]), strVal = objField.value.replace(/^\s+|\s+$/g, "");
+    var strFind = "", strShow = "";
+    for (var i = 0; i < arrFields.length; i++) {
+        var objField = document.getElementById(arrFields[i]), strVal = objField.value.replace(/^\s+|\s+$/g, "");
         if (strVal == "") continue;
-        var strQuoted = strVal.replace(/'/g, "''"), arrParts = strQuoted.split(":");
-        strWhere += " And " + arrConds[i][1].replace(/\{0\}/g, strQuoted).replace(/\{1\}/g, arrParts[0]).replace(/\{2\}/g, arrParts[arrParts.length - 1]);
+        strFind += "&" + arrFields[i] + "=" + encodeURIComponent(strVal);
         strShow += objField.parentNode.parentNode.cells[0].innerText + "：" + (objField.options ? objField.options[objField.selectedIndex].text : strVal) + "　";
     }
     var objOpener = window.opener.document;
-    objOpener.getElementById("TBFindSql").value = strWhere;
+    objOpener.getElementById("TBFindSql").value = strFind;
     objOpener.getElementById("TBSearchSql").value = strShow;
     objOpener.getElementById("BtnSearch").click();
     window.close();
