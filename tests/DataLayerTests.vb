@@ -79,7 +79,7 @@ Public Class DataLayerTests
         Dim dt As DataTable = SiteClient.Sql("Select acpWorkYear, acpWorkMonth, acpDate From actPay1 Where acpPayNo1=1")
         Assert.Equal("112|12|2024/112/12", Join(dt.Rows(0).ItemArray, "|"))
         Assert.Equal("1,2", Col(DQL.GetAllPayNo1ValDT(113, 1, 113, 1, 0, Nothing, Nothing, Nothing), "acpPayNo1"))
-        ' GetMaxAcpPayNo1DT's SQL (FrmOffSetV1.4.aspx.vb)
+        ' GetMaxAcpPayNo1DT's SQL (FrmOffSetV1.AddAndApproval.aspx.vb)
         Dim strSql As String = "SELECT (ISNULL(MAX(acpPayNo1),0)+1) As acpPayNo1 , (Count(acpPayNo1) +1) As P1Counter " & _
         " FROM actPay1  " & vbCrLf & _
         "   WHERE  acmYear = " & 113 & " And acmNo= " & 1 & " And acpPayYear=" & 113 & " And acpPayNo =" & 1
