@@ -42,13 +42,13 @@ Partial Public Class FrmOffSetV1
             Dim LBCtrl As Label
             Dim TBCtrl As TextBox
 
-            Dim intAcpMoney, intAcmSeq, intAcpActNo1, intAcpActYear1, intAcpPayNo, intactWordSeq, intAcpItemSeq As Integer
+            Dim intAcpMoney, intAcmNo, intAcmNo1, intAcpPayYear, intAcpPayNo, intactWordSeq, intAcpItemSeq As Integer
             Dim strAcmWordNum As String
             Dim strAcpPassDate, strAcpPassNo, strAcpPassFlag, strAcpPassBat, strAcpPassMemo, strAcpMemo, strAcpSubMemo As String
 
 
             ' With no selected row, these keys keep their Integer default of 0, including
-            ' intAcpActYear1. The intDefYear fallback applies only when the label is missing from
+            ' intAcpPayYear. The intDefYear fallback applies only when the label is missing from
             ' a selected row.
             If DataGrid1.SelectedIndex > -1 Then
                 If DataGrid1.SelectedIndex < DataGrid1.Items.Count Then
@@ -56,27 +56,27 @@ Partial Public Class FrmOffSetV1
                     LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
                     If Not LBCtrl Is Nothing Then
                         ' Val turns an empty or non-numeric ToolTip into 0.
-                        intAcmSeq = Val(LBCtrl.ToolTip)
+                        intAcmNo = Val(LBCtrl.ToolTip)
                         strAcmWordNum = LBCtrl.Text
                     Else
-                        intAcmSeq = 0
+                        intAcmNo = 0
                         strAcmWordNum = ""
                     End If
 
                     LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
                     If Not LBCtrl Is Nothing Then
-                        intAcpActNo1 = Val(LBCtrl.Text)
+                        intAcmNo1 = Val(LBCtrl.Text)
                     Else
-                        intAcpActNo1 = 0
+                        intAcmNo1 = 0
                     End If
 
                     LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
                     If Not LBCtrl Is Nothing Then
                         intAcpPayNo = Val(LBCtrl.Text)
-                        intAcpActYear1 = Val(LBCtrl.ToolTip)
+                        intAcpPayYear = Val(LBCtrl.ToolTip)
                     Else
                         intAcpPayNo = 0
-                        intAcpActYear1 = intDefYear
+                        intAcpPayYear = intDefYear
                     End If
 
                 End If
@@ -117,7 +117,7 @@ Partial Public Class FrmOffSetV1
             ' Commas are stripped from the amount, so "1,234" is stored as 1234. An empty amount
             ' makes CDbl throw and the transaction rolls back. A missing or non-numeric batch
             ' becomes 0 through Val.
-            InsertActPay1Data(intDefYear, intAcmSeq, intAcpActYear1, intAcpPayNo, DDLAcpPayNo1.SelectedValue, intDefYear, intYear, intMonth, strAcpDate, strWorkDate, _
+            InsertActPay1Data(intDefYear, intAcmNo, intAcpPayYear, intAcpPayNo, DDLAcpPayNo1.SelectedValue, intDefYear, intYear, intMonth, strAcpDate, strWorkDate, _
                     strDefTeamNo, strLoginDepNo, vbNullString, strLoginUserName, CDbl(Replace(TBAcpMoney.Text, ",", "")), strAcpMemo, strAcpPassNo, vbNullString, _
                     strLoginUserName, Now(), strLoginUserName, _
                     IIf(CBAccPassFlag.Checked, "1", "0"), Date.Today.Date, 0, Now(), strLoginUserName, CInt(Val(strAcpPassBat)), _
@@ -154,7 +154,7 @@ Partial Public Class FrmOffSetV1
                 objCtrl7.SaveData(, SqlTran)
             End If
 
-            UpdateAcvBgtKindSetByActPayVisa1(intDefYear, intAcmSeq, intAcpActYear1, intAcpPayNo, DDLAcpPayNo1.SelectedValue, SqlCn, SqlTran)
+            UpdateAcvBgtKindSetByActPayVisa1(intDefYear, intAcmNo, intAcpPayYear, intAcpPayNo, DDLAcpPayNo1.SelectedValue, SqlCn, SqlTran)
             UpdateMyFinalFlag(intDefYear, strAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, vbNullString, 12, SqlCm, SqlCn, SqlTran)
 
             ' The approval sync runs after the commit and is not given SqlTran, so a failure there
@@ -186,25 +186,25 @@ Partial Public Class FrmOffSetV1
 
     Private Sub GetMaxPayNo1(Optional ByRef parTrans As SqlTransaction = Nothing)
         Dim LBCtrl As Label
-        Dim intAcmSeq, intAcmYear, intPayYear, intPayNo As Integer
+        Dim intAcmNo, intAcmNo1, intPayYear, intPayNo As Integer
         Dim strAcmWordNum As String
         If DataGrid1.SelectedIndex > -1 Then
             If DataGrid1.SelectedIndex < DataGrid1.Items.Count Then
 
                 LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
                 If Not LBCtrl Is Nothing Then
-                    intAcmSeq = Val(LBCtrl.ToolTip)
+                    intAcmNo = Val(LBCtrl.ToolTip)
                     strAcmWordNum = LBCtrl.Text
                 Else
-                    intAcmSeq = 0
+                    intAcmNo = 0
                     strAcmWordNum = ""
                 End If
 
                 LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
                 If Not LBCtrl Is Nothing Then
-                    intAcmYear = Val(LBCtrl.Text)
+                    intAcmNo1 = Val(LBCtrl.Text)
                 Else
-                    intAcmYear = 0
+                    intAcmNo1 = 0
                 End If
 
 
@@ -221,7 +221,7 @@ Partial Public Class FrmOffSetV1
             End If
         End If
 
-        Dim objDt As DataTable = GetMaxAcpPayNo1DT(intDefYear, intAcmSeq, intPayYear, intPayNo, , parTrans)
+        Dim objDt As DataTable = GetMaxAcpPayNo1DT(intDefYear, intAcmNo, intPayYear, intPayNo, , parTrans)
         Dim objLi1 As New ListItem
 
         If objDt.Rows.Count > 0 Then
@@ -286,7 +286,7 @@ Partial Public Class FrmOffSetV1
     End Sub
 #End Region
 
-    Private Function ChkAccSatatus() As String
+    Private Function ChkAccStatus() As String
 
         Return "OK"
     End Function
@@ -313,32 +313,32 @@ Partial Public Class FrmOffSetV1
         ' rethrown.
         Dim blnSelfConn As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parCn)
         Dim strAcpPassDate, strAcmWordNum, strAcpPassMemo, strAcpMarkDate, strSql, strAcpPassBat As String
-        Dim intAcmSeq, intAcmNo, intAcpActYear1, intAcpActNo1 As Integer
+        Dim intAcmNo, intAcmNo1, intAcpActYear1, intAcpActNo1 As Integer
         Dim intAcpPassBat As Integer
-        Dim intAcpPassMoney As Double
+        Dim dblAcpPassMoney As Double
 
         Dim LBCtrl As Label
-        Dim strCtrl As TextBox
+        Dim TBCtrl As TextBox
 
-        strCtrl = Page.FindControl("TBAcpPassDate")
-        If Not strCtrl Is Nothing Then
-            strAcpPassDate = strCtrl.Text
+        TBCtrl = Page.FindControl("TBAcpPassDate")
+        If Not TBCtrl Is Nothing Then
+            strAcpPassDate = TBCtrl.Text
         End If
 
-        strCtrl = Page.FindControl("TBAcpPassBat")
-        If Not strCtrl Is Nothing Then
-            intAcpPassBat = Val(strCtrl.Text & "")
+        TBCtrl = Page.FindControl("TBAcpPassBat")
+        If Not TBCtrl Is Nothing Then
+            intAcpPassBat = Val(TBCtrl.Text & "")
         End If
 
-        strCtrl = Page.FindControl("TBAcpPassMemo")
-        If Not strCtrl Is Nothing Then
-            strAcpPassMemo = strCtrl.Text
+        TBCtrl = Page.FindControl("TBAcpPassMemo")
+        If Not TBCtrl Is Nothing Then
+            strAcpPassMemo = TBCtrl.Text
         End If
 
-        strCtrl = Page.FindControl("TBAcpPassMoney")
-        If Not strCtrl Is Nothing Then
+        TBCtrl = Page.FindControl("TBAcpPassMoney")
+        If Not TBCtrl Is Nothing Then
             ' Commas are removed before Val, so "1,234.5" gives 1234.5. A missing box leaves 0.
-            intAcpPassMoney = Val(Replace(strCtrl.Text, ",", ""))
+            dblAcpPassMoney = Val(Replace(TBCtrl.Text, ",", ""))
         End If
 
         Try
@@ -348,7 +348,7 @@ Partial Public Class FrmOffSetV1
                 strAcmWordNum = LBCtrl.Text
                 ' Unlike Val, this implicit conversion throws on an empty or non-numeric ToolTip
                 ' instead of yielding 0.
-                intAcmSeq = LBCtrl.ToolTip
+                intAcmNo = LBCtrl.ToolTip
             End If
 
             LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
@@ -361,9 +361,9 @@ Partial Public Class FrmOffSetV1
 
             LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
             If Not LBCtrl Is Nothing Then
-                intAcmNo = Val(LBCtrl.Text)
+                intAcmNo1 = Val(LBCtrl.Text)
             Else
-                intAcmNo = 0
+                intAcmNo1 = 0
             End If
 
             If CBAccPassFlag.Checked Then
@@ -383,11 +383,11 @@ Partial Public Class FrmOffSetV1
 
 
             ' A selected value of "0" is the 未轉正 entry.
-            UpdateAccPassFlag("actPay1", intDefYear, Val(intAcmSeq), intAcpPayYear, intAcpPayNo, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, intAcpPassMoney, intAcpPassBat, strAcpPassMemo, strLoginUserName, , CInt(Val(DDLAcpPayNo1.SelectedValue)), parCn, parSqlCm, parSqlTrans)
+            UpdateAccPassFlag("actPay1", intDefYear, Val(intAcmNo), intAcpPayYear, intAcpPayNo, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, dblAcpPassMoney, intAcpPassBat, strAcpPassMemo, strLoginUserName, , CInt(Val(DDLAcpPayNo1.SelectedValue)), parCn, parSqlCm, parSqlTrans)
 
             UpdateMyFinalFlag(intDefYear, strAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, vbNullString, "12", parSqlCm, parCn, parSqlTrans)
 
-            AutoPassVisa(intDefYear, TBAcmWordNum.Text, TBAcmWordNum.ToolTip, intAcmNo, intAcpPayNo, CInt(Val(DDLAcpPayNo1.SelectedValue)), strAcpPassDate, parSqlCm, parCn, parSqlTrans)
+            AutoPassVisa(intDefYear, TBAcmWordNum.Text, TBAcmWordNum.ToolTip, intAcmNo1, intAcpPayNo, CInt(Val(DDLAcpPayNo1.SelectedValue)), strAcpPassDate, parSqlCm, parCn, parSqlTrans)
             If blnSelfConn Then parSqlTrans.Commit()
         Catch ex As Exception
             If blnSelfConn Then
@@ -428,26 +428,26 @@ Partial Public Class FrmOffSetV1
         Dim SqlTran As SqlClient.SqlTransaction = SqlCn.BeginTransaction()
         SqlCm.Connection = SqlCn
         SqlCm.Transaction = SqlTran
-        Dim intAcpPayNo, intAcpFlowSeq, intAcpActYear1 As Integer
+        Dim intAcpPayNo, intAcpPayYear, intAcmNo As Integer
         Try
-            Dim intAcpActNo1 As Integer
+            Dim intAcmNo1 As Integer
             Dim strAcpUnitPassMemo As String = ""
             Dim strAUser As String = ""
             Dim LBCtrl As Label
             LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
             If Not LBCtrl Is Nothing Then
                 intAcpPayNo = LBCtrl.Text
-                intAcpFlowSeq = LBCtrl.ToolTip
+                intAcpPayYear = LBCtrl.ToolTip
             End If
 
             LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
             If Not LBCtrl Is Nothing Then
-                intAcpActNo1 = LBCtrl.Text
+                intAcmNo1 = LBCtrl.Text
             End If
 
             LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
             If Not LBCtrl Is Nothing Then
-                intAcpActYear1 = LBCtrl.ToolTip
+                intAcmNo = LBCtrl.ToolTip
             End If
 
 
@@ -461,7 +461,7 @@ Partial Public Class FrmOffSetV1
                 strAcpUnitPassDate = ""
             End If
 
-            UpdateAcpUnitPassFlag("actPay1", intDefYear, intAcpActYear1, IIf(CBAcpUnitPassFlag.Checked, "1", "0"), strAcpUnitPassDate, strLoginUserName, -1, -1, -1, intAcpFlowSeq, intAcpPayNo, CInt(Val(DDLAcpPayNo1.SelectedValue)), strAcpUnitPassMemo, SqlCn, SqlCm, SqlTran)
+            UpdateAcpUnitPassFlag("actPay1", intDefYear, intAcmNo, IIf(CBAcpUnitPassFlag.Checked, "1", "0"), strAcpUnitPassDate, strLoginUserName, -1, -1, -1, intAcpPayYear, intAcpPayNo, CInt(Val(DDLAcpPayNo1.SelectedValue)), strAcpUnitPassMemo, SqlCn, SqlCm, SqlTran)
 
             SqlTran.Commit()
 

@@ -99,26 +99,26 @@ Partial Public Class FrmOffSetV1
         TxtClear(True)
         Dim objCtrl As Label
         Dim objCtrl2 As TextBox
-        Dim intAddAcmNo As Integer = 0
-        Dim intParAcmNo1 As Integer = 0
+        Dim intAcmNo As Integer = 0
+        Dim intAcmNo1 As Integer = 0
         Dim intAcpPayNo As Integer = 0
         Dim intAcpPayYear As Integer = 0
-        Dim strParAcmWordNum As String
+        Dim strAcmWordNum As String
 
         If DataGrid1.SelectedIndex > -1 AndAlso DataGrid1.SelectedIndex < DataGrid1.Items.Count Then
             objCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
             If Not objCtrl Is Nothing Then
-                intAddAcmNo = Val(objCtrl.ToolTip)
-                strParAcmWordNum = objCtrl.Text
+                intAcmNo = Val(objCtrl.ToolTip)
+                strAcmWordNum = objCtrl.Text
             Else
-                intAddAcmNo = 0
-                strParAcmWordNum = ""
+                intAcmNo = 0
+                strAcmWordNum = ""
             End If
             objCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
             If Not objCtrl Is Nothing Then
-                intParAcmNo1 = Val(objCtrl.Text)
+                intAcmNo1 = Val(objCtrl.Text)
             Else
-                intParAcmNo1 = 0
+                intAcmNo1 = 0
             End If
 
 
@@ -132,15 +132,15 @@ Partial Public Class FrmOffSetV1
             End If
         End If
 
-        Dim parAcpMemo As DataTable = GetAcpMemo(intDefYear, intAddAcmNo, intAcpPayYear, intAcpPayNo, intParAcmNo1, Nothing)
-        If parAcpMemo.Rows.Count > 0 Then
+        Dim dtAcpMemo As DataTable = GetAcpMemo(intDefYear, intAcmNo, intAcpPayYear, intAcpPayNo, intAcmNo1, Nothing)
+        If dtAcpMemo.Rows.Count > 0 Then
             objCtrl2 = FindControl("TBAcpMemo")
             If Not objCtrl2 Is Nothing Then
-                objCtrl2.Text = parAcpMemo.Rows(0)("acpMemo") & ""
+                objCtrl2.Text = dtAcpMemo.Rows(0)("acpMemo") & ""
             End If
             objCtrl2 = FindControl("TBAcpSubMemo")
             If Not objCtrl2 Is Nothing Then
-                objCtrl2.Text = parAcpMemo.Rows(0)("acpSubMemo") & ""
+                objCtrl2.Text = dtAcpMemo.Rows(0)("acpSubMemo") & ""
             End If
         End If
 
@@ -159,7 +159,7 @@ Partial Public Class FrmOffSetV1
             If DataGrid1.SelectedIndex < 0 Or DataGrid1.SelectedIndex > DataGrid1.Items.Count - 1 Then
                 WebMsgFun.Show("請點選一筆資料。")
             Else
-                Dim strPassFlag As String = ChkAccSatatus()
+                Dim strPassFlag As String = ChkAccStatus()
                 If strPassFlag <> "OK" Then
                     WebMsgFun.Show(strPassFlag)
                 Else
@@ -243,7 +243,7 @@ Partial Public Class FrmOffSetV1
     '刪除
     Private Sub BtnDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnDelete.Click
         If DataGrid1.Items.Count > 0 Then
-            Dim strPassFlag As String = ChkAccSatatus()
+            Dim strPassFlag As String = ChkAccStatus()
             If strPassFlag <> "OK" Then
                 WebMsgFun.Show(strPassFlag)
             Else
@@ -333,9 +333,9 @@ Partial Public Class FrmOffSetV1
     End Sub
 
     Private Sub GetCurrentData(ByVal parAcmYear As Integer, Optional ByVal parAcmNoPrv As Integer = 0, Optional ByVal parAcmNo1 As Integer = -1, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parWorkDepCode As String = Nothing, Optional ByVal parBgtDepCode As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parAcmKidNum As String = Nothing, Optional ByVal parSMonth As Integer = 0, Optional ByVal parEMonth As Integer = 0, Optional ByVal parAcvPrePayFlag As String = "1", Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
-        Dim parMyDT As New DataTable
-        parMyDT = DB.OffSet.DAT.DQL.GetActPayDT2(intDefYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayMonth, parWorkDepCode, parBgtDepCode, parAcmWordNum, strDefKidNum, strDefKidNumNot, parSMonth, parEMonth, "1", parWhereTxt, parOrderTxt, Nothing, Nothing, Nothing)
-        With parMyDT
+        Dim dt As New DataTable
+        dt = DB.OffSet.DAT.DQL.GetActPayDT2(intDefYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayMonth, parWorkDepCode, parBgtDepCode, parAcmWordNum, strDefKidNum, strDefKidNumNot, parSMonth, parEMonth, "1", parWhereTxt, parOrderTxt, Nothing, Nothing, Nothing)
+        With dt
             If .Rows.Count > 0 Then
                 '有資料
                 ShowGridSelectData(.Rows(0))
@@ -348,16 +348,16 @@ Partial Public Class FrmOffSetV1
 
     Private Sub MoveToCurrentData(Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
         '----------------------------------------------------------------
-        Dim parMyDT As New DataTable
+        Dim dt As New DataTable
         If strLoadSortDepFlag = 0 Then
-            parMyDT = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Nothing, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Nothing)
+            dt = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Nothing, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Nothing)
         Else
-            parMyDT = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Nothing)
+            dt = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Nothing)
         End If
         Dim myArr() As String
         If parAcmWordNum <> Nothing Then myArr = parAcmWordNum.Split("-"c)
         Dim intI As Integer
-        With parMyDT
+        With dt
             If .Rows.Count > 0 Then
                 '有資料
                 For intI = 0 To .Rows.Count - 1
@@ -365,7 +365,7 @@ Partial Public Class FrmOffSetV1
                         If .Rows(intI)("acmYear") = intDefYear AndAlso _
                                 .Rows(intI)("acmNo") = parAcmNo AndAlso .Rows(intI)("acmNo1") = parAcmNo1 AndAlso _
                                 .Rows(intI)("acpPayYear") = parAcpPayYear AndAlso .Rows(intI)("acpPayNo") = parAcpPayNo Then
-                            DataGrid1.DataSource = parMyDT
+                            DataGrid1.DataSource = dt
                             DataGrid1.SelectedIndex = intI Mod DataGrid1.PageSize
                             DataGrid1.CurrentPageIndex = intI \ DataGrid1.PageSize
                             DataGrid1.DataBind()
@@ -385,7 +385,7 @@ Partial Public Class FrmOffSetV1
                                         GoTo nextStep
                                     End If
                                 End If
-                                DataGrid1.DataSource = parMyDT
+                                DataGrid1.DataSource = dt
                                 DataGrid1.SelectedIndex = intI Mod DataGrid1.PageSize
                                 DataGrid1.CurrentPageIndex = intI \ DataGrid1.PageSize
                                 DataGrid1.DataBind()
@@ -402,7 +402,7 @@ Partial Public Class FrmOffSetV1
                                         GoTo nextStep
                                     End If
                                 End If
-                                DataGrid1.DataSource = parMyDT
+                                DataGrid1.DataSource = dt
                                 DataGrid1.SelectedIndex = intI Mod DataGrid1.PageSize
                                 DataGrid1.CurrentPageIndex = intI \ DataGrid1.PageSize
                                 DataGrid1.DataBind()
@@ -433,26 +433,26 @@ nextStep:
         TBAcmMarkDate.Text = WDateToCDate(parRow("acpMarkDate"))
         TBAcmMoney.Text = Format(Val(parRow("acpMoney") & ""), "#,0")
 
-        Dim intAddAcmNo As Integer
-        Dim intAddAcmNo1 As Integer
+        Dim intAcmNo As Integer
+        Dim intAcmNo1 As Integer
         Dim intAcpPayNo As Integer
         Dim intAcpPayYear As Integer
-        Dim strParAcmWordNum As String
+        Dim strAcmWordNum As String
         Dim objLbl As Label
         If DataGrid1.SelectedIndex > -1 AndAlso DataGrid1.SelectedIndex < DataGrid1.Items.Count Then
             objLbl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
             If Not objLbl Is Nothing Then
-                intAddAcmNo = Val(objLbl.ToolTip)
-                strParAcmWordNum = objLbl.Text
+                intAcmNo = Val(objLbl.ToolTip)
+                strAcmWordNum = objLbl.Text
             Else
-                intAddAcmNo = 0
-                strParAcmWordNum = ""
+                intAcmNo = 0
+                strAcmWordNum = ""
             End If
             objLbl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
             If Not objLbl Is Nothing Then
-                intAddAcmNo1 = Val(objLbl.Text)
+                intAcmNo1 = Val(objLbl.Text)
             Else
-                intAddAcmNo1 = 0
+                intAcmNo1 = 0
             End If
 
             objLbl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
@@ -470,7 +470,7 @@ nextStep:
         End If
         bolDDLPayNoFlag = False
 
-        Me.ShowActPay1Data(intDefYear, intAddAcmNo, intAcpPayYear, intAcpPayNo, DDLAcpPayNo1.SelectedValue, 0, Nothing, Nothing, Nothing)
+        Me.ShowActPay1Data(intDefYear, intAcmNo, intAcpPayYear, intAcpPayNo, DDLAcpPayNo1.SelectedValue, 0, Nothing, Nothing, Nothing)
 
     End Sub
 

@@ -172,8 +172,8 @@ Partial Public Class FrmOffSetV1
     Dim strDefDepNo, strDefDepName, strDefRankNo As String
     Dim strDefTeamNo, strDefTeamName As String
     ''' <summary>
-    ''' Starts as the text "9" until it is assigned. Being a String, any check against it compares
-    ''' text, not numbers.
+    ''' Starts as the text "9" until it is assigned. A check against a number, as in CheckBtnFun,
+    ''' converts the text to a number first.
     ''' </summary>
     Dim strDefUserLevel As String = "9"
 
@@ -191,7 +191,7 @@ Partial Public Class FrmOffSetV1
     Dim objCtrl7 As AppCtrls.UCActPayProd
 
     ''' <summary>
-    ''' All six of these names are typed As Object, for the same reason as the String lists above.
+    ''' The four objTmpCtrl fields are typed As Object, each by its own As clause.
     ''' </summary>
     Dim objTmpCtrl3 As Object
     Dim objTmpCtrl5 As Object
@@ -206,10 +206,7 @@ Partial Public Class FrmOffSetV1
     Dim strAutoUnitPass As String = "1"
     Dim strLoadSortDepFlag As String = "0"
     Dim strLoadAddMe As String = ""
-    ''' <summary>
-    ''' Despite its prefix this field is a String, so its default is the text "1", not True.
-    ''' </summary>
-    Dim bolAllowAdd As String = "1"
+    Dim strAllowAdd As String = "1"
     Dim strShowNotUnitPass As String = "0"
     ''' <summary>
     ''' With no initializer this is Nothing, not an empty string. VB's = comparison treats Nothing
