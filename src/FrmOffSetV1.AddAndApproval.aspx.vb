@@ -42,9 +42,9 @@ Partial Public Class FrmOffSetV1
             Dim LBCtrl As Label
             Dim TBCtrl As TextBox
 
-            Dim intAcpMoney, intAcmNo, intAcmNo1, intAcpPayYear, intAcpPayNo, intactWordSeq, intAcpItemSeq As Integer
+            Dim intAcmNo, intAcmNo1, intAcpPayYear, intAcpPayNo As Integer
             Dim strAcmWordNum As String
-            Dim strAcpPassDate, strAcpPassNo, strAcpPassFlag, strAcpPassBat, strAcpPassMemo, strAcpMemo, strAcpSubMemo As String
+            Dim strAcpPassDate, strAcpPassNo, strAcpPassBat, strAcpMemo, strAcpSubMemo As String
 
 
             ' With no selected row, these keys keep their Integer default of 0, including
@@ -108,11 +108,10 @@ Partial Public Class FrmOffSetV1
             End If
 
 
-            Dim sqlTe As SqlTransaction = SqlTran
             ' This must run before InsertActPay1Data. It puts the next pay number at the top of
             ' DDLAcpPayNo1 and selects it, and that SelectedValue is what the insert stores. The
             ' lookup runs in the insert's transaction.
-            GetMaxPayNo1(sqlTe)
+            GetMaxPayNo1(SqlTran)
 
             ' Commas are stripped from the amount, so "1,234" is stored as 1234. An empty amount
             ' makes CDbl throw and the transaction rolls back. A missing or non-numeric batch
@@ -312,8 +311,8 @@ Partial Public Class FrmOffSetV1
         ' transaction and connection. Otherwise they stay with the caller and the exception is
         ' rethrown.
         Dim blnSelfConn As Boolean = BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parCn)
-        Dim strAcpPassDate, strAcmWordNum, strAcpPassMemo, strAcpMarkDate, strSql, strAcpPassBat As String
-        Dim intAcmNo, intAcmNo1, intAcpActYear1, intAcpActNo1 As Integer
+        Dim strAcpPassDate, strAcmWordNum, strAcpPassMemo As String
+        Dim intAcmNo, intAcmNo1 As Integer
         Dim intAcpPassBat As Integer
         Dim dblAcpPassMoney As Double
 
@@ -383,7 +382,7 @@ Partial Public Class FrmOffSetV1
 
 
             ' A selected value of "0" is the 未轉正 entry.
-            UpdateAccPassFlag("actPay1", intDefYear, Val(intAcmNo), intAcpPayYear, intAcpPayNo, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, dblAcpPassMoney, intAcpPassBat, strAcpPassMemo, strLoginUserName, , CInt(Val(DDLAcpPayNo1.SelectedValue)), parCn, parSqlCm, parSqlTrans)
+            UpdateAccPassFlag("actPay1", intDefYear, intAcmNo, intAcpPayYear, intAcpPayNo, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, dblAcpPassMoney, intAcpPassBat, strAcpPassMemo, strLoginUserName, , CInt(Val(DDLAcpPayNo1.SelectedValue)), parCn, parSqlCm, parSqlTrans)
 
             UpdateMyFinalFlag(intDefYear, strAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), strAcpPassDate, vbNullString, "12", parSqlCm, parCn, parSqlTrans)
 
@@ -432,7 +431,6 @@ Partial Public Class FrmOffSetV1
         Try
             Dim intAcmNo1 As Integer
             Dim strAcpUnitPassMemo As String = ""
-            Dim strAUser As String = ""
             Dim LBCtrl As Label
             LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
             If Not LBCtrl Is Nothing Then

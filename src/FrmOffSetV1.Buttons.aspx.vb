@@ -333,7 +333,7 @@ Partial Public Class FrmOffSetV1
     End Sub
 
     Private Sub GetCurrentData(ByVal parAcmYear As Integer, Optional ByVal parAcmNoPrv As Integer = 0, Optional ByVal parAcmNo1 As Integer = -1, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcpPayNo1 As Integer = 0, Optional ByVal parAcpPayMonth As Integer = 0, Optional ByVal parWorkDepCode As String = Nothing, Optional ByVal parBgtDepCode As String = Nothing, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parAcmKidNum As String = Nothing, Optional ByVal parSMonth As Integer = 0, Optional ByVal parEMonth As Integer = 0, Optional ByVal parAcvPrePayFlag As String = "1", Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
-        Dim dt As New DataTable
+        Dim dt As DataTable
         dt = DB.OffSet.DAT.DQL.GetActPayDT2(intDefYear, parAcmNoPrv, parAcmNo1, parAcpPayYear, parAcpPayNo, parAcpPayNo1, parAcpPayMonth, parWorkDepCode, parBgtDepCode, parAcmWordNum, strDefKidNum, strDefKidNumNot, parSMonth, parEMonth, "1", parWhereTxt, parOrderTxt, Nothing, Nothing, Nothing)
         With dt
             If .Rows.Count > 0 Then
@@ -348,11 +348,11 @@ Partial Public Class FrmOffSetV1
 
     Private Sub MoveToCurrentData(Optional ByVal parAcmNo As Integer = 0, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcpPayYear As Integer = 0, Optional ByVal parAcpPayNo As Integer = 0, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
         '----------------------------------------------------------------
-        Dim dt As New DataTable
+        Dim dt As DataTable
         If strLoadSortDepFlag = 0 Then
-            dt = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Nothing, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Nothing)
+            dt = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Nothing, TBFindSql.Value, Nothing)
         Else
-            dt = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), Nothing)
+            dt = Me.LoadGrid1Data(0, 0, 0, 0, Nothing, 0, Server.HtmlEncode(DDLSortMonth.SelectedValue), Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, TBFindSql.Value, Nothing)
         End If
         Dim myArr() As String
         If parAcmWordNum <> Nothing Then myArr = parAcmWordNum.Split("-"c)

@@ -181,11 +181,11 @@ Partial Public Class FrmOffSetV1
         If strLoadSortDepFlag = 0 Then
             dt = LoadGrid1Data(parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, _
                                      parAcmWordNum, parSMonth, IIf(parEMonth <> 0, parEMonth, Server.HtmlEncode(DDLSortMonth.SelectedValue)), _
-                                     Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, parField, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), strOrderTxt)
+                                     Server.HtmlEncode(DDLSortDep.SelectedValue), Nothing, parField, TBFindSql.Value, strOrderTxt)
         Else
             dt = LoadGrid1Data(parAcmNo, parAcmNo1, parAcpPayYear, parAcpPayNo, _
                                     parAcmWordNum, parSMonth, IIf(parEMonth <> 0, parEMonth, Server.HtmlEncode(DDLSortMonth.SelectedValue)), _
-                                    Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), parField, Server.HtmlDecode(Server.HtmlEncode(TBFindSql.Value)), strOrderTxt)
+                                    Nothing, Server.HtmlEncode(DDLSortDep.SelectedValue), parField, TBFindSql.Value, strOrderTxt)
         End If
         DataGrid1.DataSource = dt
         LBRecordCnt.Text = dt.Rows.Count
