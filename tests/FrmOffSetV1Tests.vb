@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Jobs 1 to 13 of FrmOffSetV1, through the started site.</summary>
+''' <summary>FrmOffSetV1's list, entries and approvals, through the started site.</summary>
 <Collection("db")>
 Public Class FrmOffSetV1Tests
     Private Shared ReadOnly Y As Integer = Date.Today.Year - 1911
@@ -63,7 +63,7 @@ Public Class FrmOffSetV1Tests
     End Function
 
     <Fact>
-    Public Sub Job01_OpenListsReadyPaymentsAndShowsTheFirstRow()
+    Public Sub OpenListsReadyPaymentsAndShowsTheFirstRow()
         Pays("10", "")
         SiteClient.Sql("Update actPay Set acpReadyFlag='0' Where acmNo=2")
         Dim c As SiteClient = Open()
@@ -75,7 +75,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job02_FilterListsAgain()
+    Public Sub FilterListsAgain()
         Pays("1", "", "0")
         SiteClient.Sql("Delete From basDep Where depCode='D1'")
         SiteClient.Sql("Insert Into basDep (depCode, depName) Values ('D1', 'D1')")
@@ -89,7 +89,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job03_SearchListsTheMatchingRowsWithAllSortLists()
+    Public Sub SearchListsTheMatchingRowsWithAllSortLists()
         Pays("", "", "")
         Dim c As SiteClient = Open()
         Post(c, "__EVENTTARGET", "DDLSortMonth", "DDLSortMonth", "1")
@@ -99,7 +99,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job04_HeaderSortsThenReverses()
+    Public Sub HeaderSortsThenReverses()
         Pays("", "", "")
         SiteClient.Sql("Update actPay Set acpMoney=10-acmNo")
         Dim c As SiteClient = Open()
@@ -111,7 +111,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job05_PagerMovesThroughTheList()
+    Public Sub PagerMovesThroughTheList()
         Pays("", "", "", "", "", "", "", "", "", "", "", "")
         Dim c As SiteClient = Open()
         Post(c, "__EVENTTARGET", Link(c, "2"))
@@ -120,7 +120,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job06And07_SelectARowThenPickAnEntry()
+    Public Sub SelectARowThenPickAnEntry()
         Pays("1", "00")
         SiteClient.Sql("Update actPay Set acpPassFlag='1' Where acmNo=2")
         Dim c As SiteClient = Open()
@@ -134,7 +134,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job08_AddRefusesAnEmptyAmountThenSavesTheNextEntry()
+    Public Sub AddRefusesAnEmptyAmountThenSavesTheNextEntry()
         Pays("1")
         Dim c As SiteClient = Open()
         Post(c, "BtnAdd", "新增")
@@ -150,7 +150,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job09_EditSavesTheChosenEntry()
+    Public Sub EditSavesTheChosenEntry()
         Pays("00")
         Dim c As SiteClient = Open()
         Post(c, "__EVENTTARGET", "DDLAcpPayNo1", "DDLAcpPayNo1", "2")
@@ -163,7 +163,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job10_DeleteRemovesTheEntryWithItsVouchersAndPayee()
+    Public Sub DeleteRemovesTheEntryWithItsVouchersAndPayee()
         Pays("00")
         SiteClient.Sql("Insert Into actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acvNo1, acvMoney) Values (@p0, 1, @p0, 1, 2, 1, 50)", Y)
         SiteClient.Sql("Insert Into actPayName (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, apnName) Values (@p0, 1, @p0, 1, 2, 'A')", Y)
@@ -176,7 +176,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job11_CancelLeavesAddWithNothingSaved()
+    Public Sub CancelLeavesAddWithNothingSaved()
         Pays("0")
         Dim c As SiteClient = Open()
         Post(c, "BtnAdd", "新增")
@@ -187,7 +187,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job12_AccountingApprovalSetsAndClearsTheEntry()
+    Public Sub AccountingApprovalSetsAndClearsTheEntry()
         Pays("0")
         SiteClient.Sql("Insert Into actPayVisa1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acvNo1, acvMoney) Values (@p0, 1, @p0, 1, 1, 1, 50)", Y)
         Dim c As SiteClient = Open("2")
@@ -201,7 +201,7 @@ Public Class FrmOffSetV1Tests
     End Sub
 
     <Fact>
-    Public Sub Job13_UnitApprovalSetsTheEntry()
+    Public Sub UnitApprovalSetsTheEntry()
         Pays("00")
         Dim c As SiteClient = Open("5")
         Post(c, "__EVENTTARGET", "DDLAcpPayNo1", "DDLAcpPayNo1", "2")

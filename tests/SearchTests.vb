@@ -1,7 +1,7 @@
 Imports System.Linq
 Imports System.Text.RegularExpressions
 
-''' <summary>FrmSearchPay1 (jobs 14, 15) in the session year: the current one, as Web.config leaves Default_Year empty.</summary>
+''' <summary>FrmSearchPay1 in the session year: the current one, as Web.config leaves Default_Year empty.</summary>
 <Collection("db")>
 Public Class SearchTests
     Private ReadOnly intYear As Integer = Date.Today.Year - 1911
