@@ -276,7 +276,7 @@ Partial Public Class FrmOffSetV1
         End If
 
     End Sub
-    Protected Sub DDLPayNo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DDLAcpPayNo1.SelectedIndexChanged
+    Protected Sub DDLAcpPayNo1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DDLAcpPayNo1.SelectedIndexChanged
         ' The flag is a page field and is not kept in ViewState. It is False at the start of every
         ' request and True only after this event in the same request.
         bolDDLPayNoFlag = True

@@ -49,25 +49,25 @@ Partial Public Class FrmOffSetV1
             End If
             objCtrl.ToolTip = ""
         End If
-        Dim objCtrl2 As TextBox = FindControl("TBAcpMemo")
-        If Not objCtrl2 Is Nothing Then
-            objCtrl2.Text = ""
+        Dim TBCtrl As TextBox = FindControl("TBAcpMemo")
+        If Not TBCtrl Is Nothing Then
+            TBCtrl.Text = ""
         End If
-        objCtrl2 = FindControl("TBAcpSubMemo")
-        If Not objCtrl2 Is Nothing Then
-            objCtrl2.Text = ""
+        TBCtrl = FindControl("TBAcpSubMemo")
+        If Not TBCtrl Is Nothing Then
+            TBCtrl.Text = ""
         End If
-        objCtrl2 = FindControl("TBAcpGroupNo")
-        If Not objCtrl2 Is Nothing Then
-            objCtrl2.Text = ""
+        TBCtrl = FindControl("TBAcpGroupNo")
+        If Not TBCtrl Is Nothing Then
+            TBCtrl.Text = ""
         End If
-        objCtrl2 = FindControl("TBAcpPassDate")
-        If Not objCtrl2 Is Nothing Then
-            objCtrl2.Text = ""
+        TBCtrl = FindControl("TBAcpPassDate")
+        If Not TBCtrl Is Nothing Then
+            TBCtrl.Text = ""
         End If
-        objCtrl2 = FindControl("TBAcpPassMemo")
-        If Not objCtrl2 Is Nothing Then
-            objCtrl2.Text = ""
+        TBCtrl = FindControl("TBAcpPassMemo")
+        If Not TBCtrl Is Nothing Then
+            TBCtrl.Text = ""
         End If
 
     End Sub
@@ -98,7 +98,7 @@ Partial Public Class FrmOffSetV1
         ViewState("strWorkStatus") = "add" 'add:新增狀態
         TxtClear(True)
         Dim objCtrl As Label
-        Dim objCtrl2 As TextBox
+        Dim TBCtrl As TextBox
         Dim intAcmNo As Integer = 0
         Dim intAcmNo1 As Integer = 0
         Dim intAcpPayNo As Integer = 0
@@ -134,13 +134,13 @@ Partial Public Class FrmOffSetV1
 
         Dim dtAcpMemo As DataTable = GetAcpMemo(intDefYear, intAcmNo, intAcpPayYear, intAcpPayNo, intAcmNo1, Nothing)
         If dtAcpMemo.Rows.Count > 0 Then
-            objCtrl2 = FindControl("TBAcpMemo")
-            If Not objCtrl2 Is Nothing Then
-                objCtrl2.Text = dtAcpMemo.Rows(0)("acpMemo") & ""
+            TBCtrl = FindControl("TBAcpMemo")
+            If Not TBCtrl Is Nothing Then
+                TBCtrl.Text = dtAcpMemo.Rows(0)("acpMemo") & ""
             End If
-            objCtrl2 = FindControl("TBAcpSubMemo")
-            If Not objCtrl2 Is Nothing Then
-                objCtrl2.Text = dtAcpMemo.Rows(0)("acpSubMemo") & ""
+            TBCtrl = FindControl("TBAcpSubMemo")
+            If Not TBCtrl Is Nothing Then
+                TBCtrl.Text = dtAcpMemo.Rows(0)("acpSubMemo") & ""
             End If
         End If
 
@@ -213,19 +213,19 @@ Partial Public Class FrmOffSetV1
             ElseIf ViewState("strWorkStatus") = "add" Then
                 If UpdateAddData() = "N" Then Exit Sub
                 If DataGrid1.SelectedIndex > -1 AndAlso DataGrid1.SelectedIndex < DataGrid1.Items.Count Then
-                    Dim objCtrl2 As Label = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
-                    If Not objCtrl2 Is Nothing Then
-                        strLoadAddMe = objCtrl2.Text
-                        intAddAcmNo = CInt(objCtrl2.ToolTip)
+                    Dim LBCtrl As Label = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmWordNum")
+                    If Not LBCtrl Is Nothing Then
+                        strLoadAddMe = LBCtrl.Text
+                        intAddAcmNo = CInt(LBCtrl.ToolTip)
                     End If
-                    objCtrl2 = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
-                    If Not objCtrl2 Is Nothing Then
-                        intAddAcmNo1 = Val(objCtrl2.Text)
+                    LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1")
+                    If Not LBCtrl Is Nothing Then
+                        intAddAcmNo1 = Val(LBCtrl.Text)
                     End If
-                    objCtrl2 = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
-                    If Not objCtrl2 Is Nothing Then
-                        intAddAcpPayNo = Val(objCtrl2.Text)
-                        intAddAcpPayYear = Val(objCtrl2.ToolTip)
+                    LBCtrl = DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcpPayNo")
+                    If Not LBCtrl Is Nothing Then
+                        intAddAcpPayNo = Val(LBCtrl.Text)
+                        intAddAcpPayYear = Val(LBCtrl.ToolTip)
                     End If
                 End If
                 intAddAcmYear = intDefYear

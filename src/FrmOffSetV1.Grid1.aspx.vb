@@ -11,9 +11,9 @@ Partial Public Class FrmOffSetV1
 
 #Region "Grid1_方法"
 
-    Private Sub SetCBStatus(ByRef parQuot As String, ByRef parUserName As String, ByRef parDateTime As String)
+    Private Sub SetCBStatus(ByRef parFlag As String, ByRef parUserName As String, ByRef parDateTime As String)
         If CBSecrearyFlag.Checked Then
-            parQuot = IIf(CBSecrearyFlag.Checked, "1", "0")
+            parFlag = IIf(CBSecrearyFlag.Checked, "1", "0")
             If CBSecrearyFlag.ToolTip = "" Then
                 parUserName = strLoginUserName
                 parDateTime = Date.Now
@@ -29,7 +29,7 @@ Partial Public Class FrmOffSetV1
                 End If
             End If
         Else
-            parQuot = "0"
+            parFlag = "0"
             parUserName = ""
             parDateTime = ""
         End If
