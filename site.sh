@@ -76,7 +76,14 @@ start() {
 run_tests() {
     local out=.run/xunit.txt rc=0
     mkdir -p .run
-    mono "$XUNIT" tests/bin/Debug/net48/Tests.dll -noshadow 2>&1 | tee $out || rc=$?
+    # Mono may hang when xunit unloads the tests' AppDomain (its timer thread dies on the abort),
+    # after the tests have run: such a run is stopped after five minutes and run once more.
+    for _ in 1 2; do
+        rc=0
+        timeout -k 10 300 mono "$XUNIT" tests/bin/Debug/net48/Tests.dll -noshadow 2>&1 | tee $out || rc=$?
+        [ "$rc" = 124 ] || [ "$rc" = 137 ] || break
+        echo "The test runner hung; running the tests once more." >&2
+    done
     local total failed errors
     total=$(sed -n 's/.*Total: \([0-9]*\),.*/\1/p' $out | tail -1)
     failed=$(sed -n 's/.*Failed: \([0-9]*\),.*/\1/p' $out | tail -1)
